@@ -45,10 +45,12 @@ Public Class XPPanel
 
         ' The gradient runs to three times the width, so only its first third shows. At a width of
         ' 200, vW is 196 and the gradient ends at 588, while the header ends at 198.
-        vBRect = New LinearGradientBrush(New Point(x, y), New Point(vW * 3, y), Color.FromKnownColor(KnownColor.WhiteSmoke), Color.FromKnownColor(KnownColor.GradientActiveCaption))
+        vBRect = New LinearGradientBrush(New Point(x, y), New Point(vW * 3, y), Color.FromKnownColor(KnownColor.WhiteSmoke), hColor)
         gr.FillPath(defBrush, gp)
         gr.FillPath(vBRect, gph2)
         If Me.bWidth > 0 Then
+            gr.DrawPath(borderPen, gp)
+            gr.DrawPath(borderPen, gph)
         End If
     End Sub
 
@@ -129,10 +131,12 @@ Public Class XPPanel
         End Get
         Set(ByVal Value As Boolean)
             ' The animation starts only on a real change; setting the current value again starts
-            ' nothing and resets the arrow to up.
+            ' nothing. The arrow shows down when collapsed and up when expanded.
             If Value <> Me.zsCollapsed Then
                 Me.zsCollapsed = Value
                 StartAction()
+            End If
+            If Me.zsCollapsed Then
                 pic1.Image = My.Resources.down
             Else
                 pic1.Image = My.Resources.up
@@ -207,14 +211,13 @@ Public Class XPPanel
     Private components As System.ComponentModel.IContainer
 
     ''' <summary>
-    ''' The direction comes from the current height, not from Collapsed: at or below the minimum
-    ''' height the panel grows, otherwise it shrinks.
+    ''' The direction comes from Collapsed: a collapsed panel shrinks, an expanded one grows.
     ''' </summary>
     Public Sub StartAction()
-        If Me.Height <= zsMinHeight Then
-            inc = 1
-        Else
+        If Me.zsCollapsed Then
             inc = -1
+        Else
+            inc = 1
         End If
         Me.Timer1.Start()
         Resizing = True
