@@ -52,6 +52,13 @@ Public Class XPPanel
             gr.DrawPath(borderPen, gp)
             gr.DrawPath(borderPen, gph)
         End If
+        defBrush.Dispose()
+        defBrush2.Dispose()
+        borderPen.Dispose()
+        vBRect.Dispose()
+        gph.Dispose()
+        gph2.Dispose()
+        gp.Dispose()
     End Sub
 
     <Category("Collapse")> _
