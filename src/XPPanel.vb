@@ -5,60 +5,57 @@ Public Class XPPanel
     Inherits System.Windows.Forms.Panel
 
     Private Sub drawRect(ByVal gr As Graphics)
-        Dim defBrush As SolidBrush
-        Dim defBrush2 As SolidBrush
+        Dim bodyBrush As SolidBrush
         Dim vW As Integer
         Dim vH As Integer
-        Dim vBRect As LinearGradientBrush
+        Dim headerBrush As LinearGradientBrush
         Dim arcWidth As Integer = 4
         Dim borderPen As Pen
         vW = Size.Width - 4
         vH = Size.Height - 4
         Dim x As Integer = 2, y As Integer = 2
-        gph = New GraphicsPath
-        gph.AddLine(x + arcWidth, y, vW - arcWidth, y)
-        gph.AddArc(x + vW - (arcWidth * 2), y, arcWidth * 2, 25, 270, 180)
-        gph.AddLine(x + arcWidth, y + 25, vW - arcWidth, y + 25)
-        gph.AddArc(x, y, arcWidth * 2, 25, 90, 180)
-        gph.CloseFigure()
+        headerOutline = New GraphicsPath
+        headerOutline.AddLine(x + arcWidth, y, vW - arcWidth, y)
+        headerOutline.AddArc(x + vW - (arcWidth * 2), y, arcWidth * 2, 25, 270, 180)
+        headerOutline.AddLine(x + arcWidth, y + 25, vW - arcWidth, y + 25)
+        headerOutline.AddArc(x, y, arcWidth * 2, 25, 90, 180)
+        headerOutline.CloseFigure()
 
         ' The header shape has rounded top corners and a square bottom edge against the body.
-        gph2 = New GraphicsPath
-        gph2.AddLine(x + arcWidth, y, vW - arcWidth, y)
-        gph2.AddArc(x + vW - (arcWidth * 2), y, (arcWidth * 2), (arcWidth * 2), 270, 90)
-        gph2.AddLine(x + vW, y + arcWidth, x + vW, y + 25)
-        gph2.AddLine(x, y + arcWidth, x, y + 25)
-        gph2.AddLine(x, y + 25, x + vW, y + 25)
-        gph2.AddArc(x, y, (arcWidth * 2), (arcWidth * 2), 180, 90)
-        gph2.CloseFigure()
+        headerPath = New GraphicsPath
+        headerPath.AddLine(x + arcWidth, y, vW - arcWidth, y)
+        headerPath.AddArc(x + vW - (arcWidth * 2), y, (arcWidth * 2), (arcWidth * 2), 270, 90)
+        headerPath.AddLine(x + vW, y + arcWidth, x + vW, y + 25)
+        headerPath.AddLine(x, y + arcWidth, x, y + 25)
+        headerPath.AddLine(x, y + 25, x + vW, y + 25)
+        headerPath.AddArc(x, y, (arcWidth * 2), (arcWidth * 2), 180, 90)
+        headerPath.CloseFigure()
 
         ' The body runs from the header bottom at y + 25 down to the bottom inset.
-        gp = New GraphicsPath
-        gp.AddLine(x + vW, y + 25, x + vW, y + vH)
-        gp.AddLine(x + vW, y + vH, x, y + vH)
-        gp.AddLine(x, y + vH, x, y + 25)
-        gp.CloseFigure()
+        bodyPath = New GraphicsPath
+        bodyPath.AddLine(x + vW, y + 25, x + vW, y + vH)
+        bodyPath.AddLine(x + vW, y + vH, x, y + vH)
+        bodyPath.AddLine(x, y + vH, x, y + 25)
+        bodyPath.CloseFigure()
 
-        defBrush = New SolidBrush(bColor)
-        defBrush2 = New SolidBrush(hColor)
+        bodyBrush = New SolidBrush(bColor)
         borderPen = New Pen(Me.borColor, CSng(Me.bWidth))
 
         ' The gradient runs to three times the width, so only its first third shows. At a width of
         ' 200, vW is 196 and the gradient ends at 588, while the header ends at 198.
-        vBRect = New LinearGradientBrush(New Point(x, y), New Point(vW * 3, y), Color.FromKnownColor(KnownColor.WhiteSmoke), hColor)
-        gr.FillPath(defBrush, gp)
-        gr.FillPath(vBRect, gph2)
+        headerBrush = New LinearGradientBrush(New Point(x, y), New Point(vW * 3, y), Color.FromKnownColor(KnownColor.WhiteSmoke), hColor)
+        gr.FillPath(bodyBrush, bodyPath)
+        gr.FillPath(headerBrush, headerPath)
         If Me.bWidth > 0 Then
-            gr.DrawPath(borderPen, gp)
-            gr.DrawPath(borderPen, gph)
+            gr.DrawPath(borderPen, bodyPath)
+            gr.DrawPath(borderPen, headerOutline)
         End If
-        defBrush.Dispose()
-        defBrush2.Dispose()
+        bodyBrush.Dispose()
         borderPen.Dispose()
-        vBRect.Dispose()
-        gph.Dispose()
-        gph2.Dispose()
-        gp.Dispose()
+        headerBrush.Dispose()
+        headerOutline.Dispose()
+        headerPath.Dispose()
+        bodyPath.Dispose()
     End Sub
 
     <Category("Collapse")> _
@@ -195,7 +192,7 @@ Public Class XPPanel
     Private borColor As Color = Color.White
     Private WithEvents pic1 As PictureBox
     Private WithEvents lblHead As Label
-    Private gph As GraphicsPath, gp As GraphicsPath, gph2 As GraphicsPath
+    Private headerOutline As GraphicsPath, bodyPath As GraphicsPath, headerPath As GraphicsPath
     Private Sub Gradient_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         Me.drawRect(e.Graphics)
         ' Keeps the arrow at the right edge after the width changes.
