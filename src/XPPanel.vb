@@ -141,9 +141,9 @@ Public Class XPPanel
                 StartAction()
             End If
             If Me.zsCollapsed Then
-                pic1.Image = My.Resources.down
+                picArrow.Image = My.Resources.down
             Else
-                pic1.Image = My.Resources.up
+                picArrow.Image = My.Resources.up
             End If
         End Set
     End Property
@@ -190,13 +190,13 @@ Public Class XPPanel
         End Set
     End Property
     Private borColor As Color = Color.White
-    Private WithEvents pic1 As PictureBox
+    Private WithEvents picArrow As PictureBox
     Private WithEvents lblHead As Label
     Private headerOutline As GraphicsPath, bodyPath As GraphicsPath, headerPath As GraphicsPath
     Private Sub Gradient_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         Me.drawRect(e.Graphics)
         ' Keeps the arrow at the right edge after the width changes.
-        pic1.Left = Me.Width - 25
+        picArrow.Left = Me.Width - 25
     End Sub
 
     ''' <summary>
@@ -254,11 +254,11 @@ Public Class XPPanel
         Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
         Me.Timer1.Interval = 10
         Me.MinimumSize = New Size(100, 0)
-        Me.pic1 = New PictureBox
-        Me.pic1.BackColor = Color.Transparent
-        Me.pic1.SizeMode = PictureBoxSizeMode.AutoSize
-        Me.pic1.Top = 6
-        Me.pic1.Image = My.Resources.up
+        Me.picArrow = New PictureBox
+        Me.picArrow.BackColor = Color.Transparent
+        Me.picArrow.SizeMode = PictureBoxSizeMode.AutoSize
+        Me.picArrow.Top = 6
+        Me.picArrow.Image = My.Resources.up
         lblHead = New Label
         ' Leaves a 10-pixel margin on each side, matching Left = 10.
         lblHead.Width = Me.Width - 20
@@ -268,7 +268,7 @@ Public Class XPPanel
         lblHead.ForeColor = Color.Black
         lblHead.BackColor = Color.Transparent
         lblHead.Font = fn
-        Me.Controls.Add(pic1)
+        Me.Controls.Add(picArrow)
         Me.Controls.Add(lblHead)
         ' Full user painting with double buffering keeps the timer-driven height changes from
         ' flickering.
@@ -295,12 +295,12 @@ Public Class XPPanel
         ' The paths are rebuilt from the size on every paint, so a resize needs a full repaint.
         Me.Refresh()
     End Sub
-    Private Sub zsPanel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Click, pic1.Click, lblHead.Click
+    Private Sub zsPanel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Click, picArrow.Click, lblHead.Click
         ' Hand is set only by MouseMove over the header strip, so clicks on the body never toggle.
         If Me.Cursor = Cursors.Hand Then Me.Collapsed = Not Me.Collapsed
     End Sub
 
-    Private Sub zsPanel_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove, pic1.MouseMove, lblHead.MouseMove
+    Private Sub zsPanel_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove, picArrow.MouseMove, lblHead.MouseMove
         Dim r As Rectangle
         r = New Rectangle(2, 2, (Me.Width - 4), 25)
         Dim leftb As Integer = r.Left
@@ -312,27 +312,27 @@ Public Class XPPanel
         If e.Location.X > leftb And e.Location.X < rightb And e.Location.Y > topp And e.Location.Y < bottomp Then
             Me.Cursor = Cursors.Hand
             If Me.Collapsed Then
-                pic1.Image = My.Resources.down_over
+                picArrow.Image = My.Resources.down_over
             Else
-                pic1.Image = My.Resources.up_over
+                picArrow.Image = My.Resources.up_over
             End If
             lblHead.ForeColor = tHColor
         Else
             Me.Cursor = Cursors.Default
             If Me.Collapsed Then
-                pic1.Image = My.Resources.down
+                picArrow.Image = My.Resources.down
             Else
-                pic1.Image = My.Resources.up
+                picArrow.Image = My.Resources.up
             End If
             lblHead.ForeColor = tColor
         End If
     End Sub
 
-    Private Sub zsPanel_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.MouseLeave, pic1.MouseLeave, lblHead.MouseLeave
+    Private Sub zsPanel_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.MouseLeave, picArrow.MouseLeave, lblHead.MouseLeave
         If Me.Collapsed Then
-            pic1.Image = My.Resources.down
+            picArrow.Image = My.Resources.down
         Else
-            pic1.Image = My.Resources.up
+            picArrow.Image = My.Resources.up
         End If
         lblHead.ForeColor = tColor
     End Sub
