@@ -301,15 +301,10 @@ Public Class XPPanel
     End Sub
 
     Private Sub zsPanel_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove, picArrow.MouseMove, lblHead.MouseMove
-        Dim r As Rectangle
-        r = New Rectangle(2, 2, (Me.Width - 4), 25)
-        Dim leftb As Integer = r.Left
-        Dim rightb As Integer = r.Right
-        Dim topp As Integer = r.Top
-        Dim bottomp As Integer = r.Bottom
+        Dim r As New Rectangle(2, 2, Me.Width - 4, 25)
         ' e.Location is relative to whichever control raised the event: the panel, the arrow or
         ' the label.
-        If e.Location.X > leftb And e.Location.X < rightb And e.Location.Y > topp And e.Location.Y < bottomp Then
+        If e.Location.X > r.Left And e.Location.X < r.Right And e.Location.Y > r.Top And e.Location.Y < r.Bottom Then
             Me.Cursor = Cursors.Hand
             If Me.Collapsed Then
                 picArrow.Image = My.Resources.down_over
